@@ -557,6 +557,10 @@ Partial Public Class Beaker1
         LOD4 = reader.ReadString()
         reader.ReadToFollowing("LinearRange")
         LDR4 = reader.ReadString()
+        ' The Info popup lists the same file's entries, one row for each element.
+        Dim elements As New System.Data.DataSet()
+        elements.ReadXml(System.AppDomain.CurrentDomain.BaseDirectory & "IData.xml")
+        ElementsGrid.ItemsSource = elements.Tables(0).DefaultView
 
         Me.DataContext = Me
     End Sub
