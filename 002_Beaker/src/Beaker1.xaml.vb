@@ -300,7 +300,7 @@ Partial Public Class Beaker1
         BeakerProp.IsOpen = True
     End Sub
     Private Sub btnClose_MouseDown(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        Me.canvas1.Children.Remove(Me)
+        CType(Me.Parent, Panel).Children.Remove(Me)
     End Sub
     ''Property window
     Private Sub OKButton_Click(sender As Object, e As RoutedEventArgs) Handles OKButton.Click
