@@ -122,8 +122,8 @@ Partial Public Class AnimControl
         End Get
         Set(value As Boolean)
             SetValue(AnimCompleteProperty, value)
-            ' Completion returns the controls to the same idle state that Stop_Click sets. This
-            ' runs only through this setter; bindings and SetValue skip it.
+            ' Completion returns the controls to the same idle state that Stop_Click sets. A value
+            ' set by binding or SetValue reaches here through BeginStrbPropertyChanged.
             If value Then
                 Start.IsEnabled = True
                 Pause.IsEnabled = False
@@ -143,18 +143,20 @@ Partial Public Class AnimControl
         End Get
         Set(value As Double)
             SetValue(ProgressProperty, value)
-            ' Like the completion reset, the slider follows Progress only when this setter is
-            ' called.
+            ' Like the completion reset, a bound value reaches here through the callback.
             ProgressSlider.Value = value
         End Set
     End Property
 
     ''' <summary>
-    ''' All four properties share this callback, and it takes no action.
+    ''' All four properties share this callback; AnimComplete and Progress pass a changed value
+    ''' on to their setters, so bound values update the controls too.
     ''' </summary>
     Private Shared Sub BeginStrbPropertyChanged(d As DependencyObject,
                                                 value As Object)
-
+        Dim args As DependencyPropertyChangedEventArgs = value
+        If args.Property Is AnimCompleteProperty Then CType(d, AnimControl).AnimComplete = args.NewValue
+        If args.Property Is ProgressProperty Then CType(d, AnimControl).Progress = args.NewValue
     End Sub
     Private Sub Slider6_ValueChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Double)) Handles SpeedSlider.ValueChanged
 
