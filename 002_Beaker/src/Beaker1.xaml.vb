@@ -76,9 +76,10 @@ Partial Public Class Beaker1
         isdragging = True
         MousePosition = e.GetPosition(sender)
         ' yy restarts on each drag from the table top, so the beaker bottom starts on the table.
-        ' For example, TableTop 500 and Height 60 give 440. xx keeps its value from the previous
-        ' drag.
+        ' For example, TableTop 500 and Height 60 give 440. xx starts from the beaker's current
+        ' left, where one is set.
         yy = TableTop - Me.Height
+        If Not Double.IsNaN(Canvas.GetLeft(Me)) Then xx = Canvas.GetLeft(Me)
         ' Capture keeps MouseMove and MouseUp arriving even when the pointer leaves the beaker
         ' during a fast drag.
         Me.CaptureMouse()
@@ -356,8 +357,8 @@ Partial Public Class Beaker1
             End If
 
             ' Only the inserted span is tested, not the whole text, so a multi-character paste
-            ' passes if the span as a whole is numeric.
-            If Not (IsNumeric(txt.Text.Substring(offset, addedChars)) Or txt.Text.Substring(offset, addedChars) = ".") Then
+            ' passes if the span as a whole is numeric. A pure deletion inserts nothing to test.
+            If addedChars > 0 AndAlso Not (IsNumeric(txt.Text.Substring(offset, addedChars)) Or txt.Text.Substring(offset, addedChars) = ".") Then
                 'undo whatever change
                 temp = True
                 txt.Text = txt.Text.Remove(offset, addedChars)
@@ -471,12 +472,12 @@ Partial Public Class Beaker1
             temp = True
             txt.Text = txt.Text.Remove(offset, addedChars)
             ' This is the only line in this handler that writes SolutionVolume; other edits leave
-            ' it as it was.
-            SolutionVolume = Convert.ToDouble(CType(sender, TextBox).Text)
+            ' it as it was, and so does a rolled-back text that is still no number, such as ".".
+            If IsNumeric(txt.Text) Then SolutionVolume = Convert.ToDouble(CType(sender, TextBox).Text)
             Exit Sub
         End If
 
-        If Not (IsNumeric(txt.Text.Substring(offset, addedChars)) Or txt.Text.Substring(offset, addedChars) = ".") Then
+        If addedChars > 0 AndAlso Not (IsNumeric(txt.Text.Substring(offset, addedChars)) Or txt.Text.Substring(offset, addedChars) = ".") Then
             'undo whatever change
             temp = True
             txt.Text = txt.Text.Remove(offset, addedChars)
@@ -557,6 +558,7 @@ Partial Public Class Beaker1
         LOD4 = reader.ReadString()
         reader.ReadToFollowing("LinearRange")
         LDR4 = reader.ReadString()
+        reader.Close()
         ' The Info popup lists the same file's entries, one row for each element.
         Dim elements As New System.Data.DataSet()
         elements.ReadXml(System.AppDomain.CurrentDomain.BaseDirectory & "IData.xml")
