@@ -10,29 +10,28 @@ Partial Public Class AnimControl
         DependencyProperty.Register("BeginStrb", GetType(System.String), GetType(AnimControl),
                                     New FrameworkPropertyMetadata("bst", FrameworkPropertyMetadataOptions.BindsTwoWayByDefault,
                                                                   New PropertyChangedCallback(
-                                                                      AddressOf BeginStrbPropertyChanged)))
+                                                                      AddressOf AnimPropertyChanged)))
 
     ''' <summary>
-    ''' Double.Parse(1) gives 1.0; the default must already be a Double, since registration checks
-    ''' it against the property type.
+    ''' The default is written 1.0, not 1, since registration checks it against the Double type.
     ''' </summary>
     Public Shared SpeedProperty As DependencyProperty =
     DependencyProperty.Register("Speed", GetType(System.Double), GetType(AnimControl),
-                                New FrameworkPropertyMetadata(Double.Parse(1), FrameworkPropertyMetadataOptions.BindsTwoWayByDefault,
+                                New FrameworkPropertyMetadata(1.0, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault,
                                                               New PropertyChangedCallback(
-                                                                      AddressOf BeginStrbPropertyChanged)))
+                                                                      AddressOf AnimPropertyChanged)))
 
     Public Shared AnimCompleteProperty As DependencyProperty =
     DependencyProperty.Register("AnimComplete", GetType(System.Boolean), GetType(AnimControl),
                                 New FrameworkPropertyMetadata(False, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault,
                                                               New PropertyChangedCallback(
-                                                                      AddressOf BeginStrbPropertyChanged)))
+                                                                      AddressOf AnimPropertyChanged)))
 
     Public Shared ProgressProperty As DependencyProperty =
     DependencyProperty.Register("Progress", GetType(System.Double), GetType(AnimControl),
-                                New FrameworkPropertyMetadata(Double.Parse(1), FrameworkPropertyMetadataOptions.BindsTwoWayByDefault,
+                                New FrameworkPropertyMetadata(1.0, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault,
                                                               New PropertyChangedCallback(
-                                                                      AddressOf BeginStrbPropertyChanged)))
+                                                                      AddressOf AnimPropertyChanged)))
 
     ''' <summary>
     ''' Idle state: only Start and the speed slider can be used.
@@ -123,7 +122,7 @@ Partial Public Class AnimControl
         Set(value As Boolean)
             SetValue(AnimCompleteProperty, value)
             ' Completion returns the controls to the same idle state that Stop_Click sets. A value
-            ' set by binding or SetValue reaches here through BeginStrbPropertyChanged.
+            ' set by binding or SetValue reaches here through AnimPropertyChanged.
             If value Then
                 Start.IsEnabled = True
                 Pause.IsEnabled = False
@@ -152,13 +151,12 @@ Partial Public Class AnimControl
     ''' All four properties share this callback; AnimComplete and Progress pass a changed value
     ''' on to their setters, so bound values update the controls too.
     ''' </summary>
-    Private Shared Sub BeginStrbPropertyChanged(d As DependencyObject,
-                                                value As Object)
-        Dim args As DependencyPropertyChangedEventArgs = value
-        If args.Property Is AnimCompleteProperty Then CType(d, AnimControl).AnimComplete = args.NewValue
-        If args.Property Is ProgressProperty Then CType(d, AnimControl).Progress = args.NewValue
+    Private Shared Sub AnimPropertyChanged(d As DependencyObject,
+                                           e As DependencyPropertyChangedEventArgs)
+        If e.Property Is AnimCompleteProperty Then CType(d, AnimControl).AnimComplete = e.NewValue
+        If e.Property Is ProgressProperty Then CType(d, AnimControl).Progress = e.NewValue
     End Sub
-    Private Sub Slider6_ValueChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Double)) Handles SpeedSlider.ValueChanged
+    Private Sub SpeedSlider_ValueChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Double)) Handles SpeedSlider.ValueChanged
 
         ' Copying the slider into Speed lets the two-way binding pass it to the bound source.
         Speed = SpeedSlider.Value
