@@ -292,7 +292,7 @@ Partial Public Class Beaker1
             SetValue(component4Property, value)
         End Set
     End Property
-    Private Sub UserControl1_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseDoubleClick
+    Private Sub Beaker_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseDoubleClick
         ' Double-click opens the property panel only for a locked beaker, and Nothing counts as
         ' empty here too. Right-clicking the solution opens it without this check.
         If lockedto = "" Then
@@ -300,7 +300,7 @@ Partial Public Class Beaker1
         End If
         BeakerProp.IsOpen = True
     End Sub
-    Private Sub btnClose_MouseDown(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Private Sub RemoveButton_MouseDown(ByVal sender As Object, ByVal e As RoutedEventArgs)
         CType(Me.Parent, Panel).Children.Remove(Me)
     End Sub
     ''Property window
@@ -316,15 +316,15 @@ Partial Public Class Beaker1
         End If
     End Sub
     ''Molarity of each dye
-    Dim temp As Boolean
+    Dim rewritingText As Boolean
     Private Sub molarityTextbox_TextChanged(sender As Object, e As System.Windows.Controls.TextChangedEventArgs)
         Dim txt As TextBox = TryCast(sender, TextBox)
-        ' temp is set just before this handler rewrites the text itself, so the TextChanged that
-        ' rewrite raises is recognised here. Unlike volumeTextbox_TextChanged, this branch does
-        ' not return, so the rolled-back text still goes through the LOD and range checks below.
-        ' Both handlers share temp.
-        If temp Then
-            temp = False
+        ' rewritingText is set just before this handler rewrites the text itself, so the
+        ' TextChanged that rewrite raises is recognised here. Unlike volumeTextbox_TextChanged,
+        ' this branch does not return, so the rolled-back text still goes through the LOD and
+        ' range checks below. Both handlers share rewritingText.
+        If rewritingText Then
+            rewritingText = False
             e.Handled = True
         Else
             'get the last entered character
@@ -335,20 +335,20 @@ Partial Public Class Beaker1
             ' Split on "." gives more than two parts when the text holds two or more dots. For
             ' example, "1.2.3" gives three, and the just-inserted characters are taken out again.
             If array.Count > 2 Then
-                temp = True
+                rewritingText = True
                 txt.Text = txt.Text.Remove(offset, addedChars)
-                Select Case sender.name
+                Select Case txt.Name
                     Case "molarity1Textbox"
-                        Concentration1 = CType(sender, TextBox).Text
+                        Concentration1 = txt.Text
                         Exit Select
                     Case "molarity2Textbox"
-                        Concentration2 = CType(sender, TextBox).Text
+                        Concentration2 = txt.Text
                         Exit Select
                     Case "molarity3Textbox"
-                        Concentration3 = CType(sender, TextBox).Text
+                        Concentration3 = txt.Text
                         Exit Select
                     Case "molarity4Textbox"
-                        Concentration4 = CType(sender, TextBox).Text
+                        Concentration4 = txt.Text
                         Exit Select
                 End Select
                 ' The nested TextChanged raised by the Remove above has already run the range
@@ -360,27 +360,27 @@ Partial Public Class Beaker1
             ' passes if the span as a whole is numeric. A pure deletion inserts nothing to test.
             If addedChars > 0 AndAlso Not (IsNumeric(txt.Text.Substring(offset, addedChars)) Or txt.Text.Substring(offset, addedChars) = ".") Then
                 'undo whatever change
-                temp = True
+                rewritingText = True
                 txt.Text = txt.Text.Remove(offset, addedChars)
             End If
         End If
 
-        Select Case sender.name
+        Select Case txt.Name
             Case "molarity1Textbox"
                 ' Empty text or a lone "." stops here, leaving Concentration1 and Info as they
                 ' were.
-                If Not IsNumeric(CType(sender, TextBox).Text) Then Exit Sub
+                If Not IsNumeric(txt.Text) Then Exit Sub
                 ' This runs on every keystroke, so a partial entry still below LOD1 is replaced at
                 ' once. For example, "0" becomes "0.5" when LOD1 is "0.5". LOD1 must hold a
                 ' number, because CDbl throws on anything else. Exit Sub stores the LOD value
                 ' without comparing it to the linear range.
-                If CDbl(CType(sender, TextBox).Text) < CDbl(LOD1) Then
-                    CType(sender, TextBox).Text = LOD1
+                If CDbl(txt.Text) < CDbl(LOD1) Then
+                    txt.Text = LOD1
                     ' Info is set after the Text assignment because that assignment raises
                     ' TextChanged again. The nested run sees a value equal to LOD1 and clears
                     ' Info, so swapping these two lines would lose the message.
                     Info.Text = "LOD = " & LOD1
-                    Concentration1 = CType(sender, TextBox).Text
+                    Concentration1 = txt.Text
                     Exit Sub
                 Else
                     Info.Text = ""
@@ -388,69 +388,69 @@ Partial Public Class Beaker1
                 ' Both sides become Double here: the text is compared as a number, and LinearRange
                 ' is scaled by 1000. For example, LDR1 "2.5" gives a ceiling of 2500, and "######"
                 ' writes it with no decimals, as "2500".
-                If CType(sender, TextBox).Text > LDR1 * 1000 Then
-                    CType(sender, TextBox).Text = (LDR1 * 1000).ToString("######")
+                If txt.Text > LDR1 * 1000 Then
+                    txt.Text = (LDR1 * 1000).ToString("######")
                     ' Same ordering rule as the LOD branch: the nested run raised by the clamp
                     ' clears Info, so the message must be written afterwards.
                     Info.Text = "Out of LR"
                 Else
                     Info.Text = ""
                 End If
-                Concentration1 = CType(sender, TextBox).Text
+                Concentration1 = txt.Text
                 Exit Select
             Case "molarity2Textbox"
-                If Not IsNumeric(CType(sender, TextBox).Text) Then Exit Sub
-                If CDbl(CType(sender, TextBox).Text) < CDbl(LOD2) Then
-                    CType(sender, TextBox).Text = LOD2
+                If Not IsNumeric(txt.Text) Then Exit Sub
+                If CDbl(txt.Text) < CDbl(LOD2) Then
+                    txt.Text = LOD2
                     Info.Text = "LOD = " & LOD2
-                    Concentration2 = CType(sender, TextBox).Text
+                    Concentration2 = txt.Text
                     Exit Sub
                 Else
                     Info.Text = ""
                 End If
-                If CType(sender, TextBox).Text > LDR2 * 1000 Then
-                    CType(sender, TextBox).Text = (LDR2 * 1000).ToString("######")
+                If txt.Text > LDR2 * 1000 Then
+                    txt.Text = (LDR2 * 1000).ToString("######")
                     Info.Text = "Out of LR"
                 Else
                     Info.Text = ""
                 End If
-                Concentration2 = CType(sender, TextBox).Text
+                Concentration2 = txt.Text
                 Exit Select
             Case "molarity3Textbox"
-                If Not IsNumeric(CType(sender, TextBox).Text) Then Exit Sub
-                If CDbl(CType(sender, TextBox).Text) < CDbl(LOD3) Then
-                    CType(sender, TextBox).Text = LOD3
+                If Not IsNumeric(txt.Text) Then Exit Sub
+                If CDbl(txt.Text) < CDbl(LOD3) Then
+                    txt.Text = LOD3
                     Info.Text = "LOD = " & LOD3
-                    Concentration3 = CType(sender, TextBox).Text
+                    Concentration3 = txt.Text
                     Exit Sub
                 Else
                     Info.Text = ""
                 End If
-                If CType(sender, TextBox).Text > LDR3 * 1000 Then
-                    CType(sender, TextBox).Text = (LDR3 * 1000).ToString("######")
+                If txt.Text > LDR3 * 1000 Then
+                    txt.Text = (LDR3 * 1000).ToString("######")
                     Info.Text = "Out of LR"
                 Else
                     Info.Text = ""
                 End If
-                Concentration3 = CType(sender, TextBox).Text
+                Concentration3 = txt.Text
                 Exit Select
             Case "molarity4Textbox"
-                If Not IsNumeric(CType(sender, TextBox).Text) Then Exit Sub
-                If CDbl(CType(sender, TextBox).Text) < CDbl(LOD4) Then
-                    CType(sender, TextBox).Text = LOD4
+                If Not IsNumeric(txt.Text) Then Exit Sub
+                If CDbl(txt.Text) < CDbl(LOD4) Then
+                    txt.Text = LOD4
                     Info.Text = "LOD = " & LOD4
-                    Concentration4 = CType(sender, TextBox).Text
+                    Concentration4 = txt.Text
                     Exit Sub
                 Else
                     Info.Text = ""
                 End If
-                If CType(sender, TextBox).Text > LDR4 * 1000 Then
-                    CType(sender, TextBox).Text = (LDR4 * 1000).ToString("######")
+                If txt.Text > LDR4 * 1000 Then
+                    txt.Text = (LDR4 * 1000).ToString("######")
                     Info.Text = "Out of LR"
                 Else
                     Info.Text = ""
                 End If
-                Concentration4 = CType(sender, TextBox).Text
+                Concentration4 = txt.Text
                 Exit Select
         End Select
     End Sub
@@ -458,8 +458,8 @@ Partial Public Class Beaker1
         Dim txt As TextBox = TryCast(sender, TextBox)
 
         ' Here the programmatic rewrite is skipped entirely, with no further checks.
-        If temp Then
-            temp = False
+        If rewritingText Then
+            rewritingText = False
             e.Handled = True
             Exit Sub
         End If
@@ -469,17 +469,17 @@ Partial Public Class Beaker1
         Dim offset As Integer = tchange.Offset
         Dim array() As String = txt.Text.Split(".")
         If array.Count > 2 Then
-            temp = True
+            rewritingText = True
             txt.Text = txt.Text.Remove(offset, addedChars)
             ' This is the only line in this handler that writes SolutionVolume; other edits leave
             ' it as it was, and so does a rolled-back text that is still no number, such as ".".
-            If IsNumeric(txt.Text) Then SolutionVolume = Convert.ToDouble(CType(sender, TextBox).Text)
+            If IsNumeric(txt.Text) Then SolutionVolume = Convert.ToDouble(txt.Text)
             Exit Sub
         End If
 
         If addedChars > 0 AndAlso Not (IsNumeric(txt.Text.Substring(offset, addedChars)) Or txt.Text.Substring(offset, addedChars) = ".") Then
             'undo whatever change
-            temp = True
+            rewritingText = True
             txt.Text = txt.Text.Remove(offset, addedChars)
         End If
 
